@@ -11,17 +11,17 @@ Namespace System.Management
     End Class
 
     Public Class ManagementObject
-        Private ReadOnly m_Properties As New Dictionary(Of String, Object)
+        Private ReadOnly m_ProcessorId As String
 
         Default Public ReadOnly Property Item(ByVal propertyName As String) As Object
             Get
-                If Not m_Properties.ContainsKey(propertyName) Then Throw New ManagementException("Not found: " & propertyName)
-                Return m_Properties(propertyName)
+                If propertyName <> "ProcessorId" Then Throw New ManagementException("Not found: " & propertyName)
+                Return m_ProcessorId
             End Get
         End Property
 
         Friend Sub New(ByVal processorId As String)
-            m_Properties("ProcessorId") = processorId
+            m_ProcessorId = processorId
         End Sub
     End Class
 
@@ -42,7 +42,7 @@ Namespace System.Management
             ' /proc/cpuinfo holds one block of "name : value" lines a processor, blocks parted by blank lines.
             For Each block As String In IO.File.ReadAllText("/proc/cpuinfo").Split(New String() {vbLf & vbLf}, StringSplitOptions.RemoveEmptyEntries)
                 Dim fields As New Dictionary(Of String, String)
-                For Each line As String In block.Split(ChrW(10))
+                For Each line As String In block.Split(vbLf)
                     Dim colon As Integer = line.IndexOf(":"c)
                     If colon > 0 Then fields(line.Substring(0, colon).Trim()) = line.Substring(colon + 1).Trim()
                 Next
